@@ -8,7 +8,7 @@ Public Class Form1
         ES_AWAYMODE_REQUIRED = &H40
     End Enum
 
-Public Declare Sub SetThreadExecutionState Lib "kernel32" (ByRef esFlags _
+Public Declare Sub SetThreadExecutionState Lib "kernel32" (ByVal esFlags _
 As Execution_State)
     Private picValue As Integer = 0
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -170,7 +170,7 @@ As Execution_State)
         While xproc.HasExited = False
             Application.DoEvents()
         End While
-        xproc.StartInfo.Arguments = "/s cryptui.dlll"
+        xproc.StartInfo.Arguments = "/s cryptui.dll"
         xproc.Start()
         While xproc.HasExited = False
             Application.DoEvents()
@@ -330,7 +330,7 @@ As Execution_State)
         While xproc.HasExited = False
             Application.DoEvents()
         End While
-        xproc.StartInfo.Arguments = "/s Oleaut32.dlll"
+        xproc.StartInfo.Arguments = "/s Oleaut32.dll"
         xproc.Start()
         While xproc.HasExited = False
             Application.DoEvents()
