@@ -42,7 +42,7 @@ As Execution_State)
             Dim downloadURL As String = ""
             versionNew = 0
             xmlDoc.XmlResolver = Nothing
-            xmlDoc.Load("http://www.toolvendor.example/MOTver.xml")
+            xmlDoc.Load(My.Settings.UpdateFeedURL)
             versionNew = xmlDoc.GetElementsByTagName("version")(0).InnerText
             downloadURL = xmlDoc.GetElementsByTagName("latest_url")(0).InnerText
 

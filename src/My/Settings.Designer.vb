@@ -43,6 +43,15 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://www.toolvendor.example/MOTver.xml")> _
+        Public ReadOnly Property UpdateFeedURL() As String
+            Get
+                Return CType(Me("UpdateFeedURL"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
