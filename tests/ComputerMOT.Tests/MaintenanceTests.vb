@@ -17,10 +17,10 @@ Public Class DefaultRun
         ClearValue(Registry.LocalMachine, SessionManager, "BootExecute")
         ClearValue(Registry.CurrentUser, PageDefrag, "EulaAccepted")
         Run = New ProgramRun()
-        SawFirstStep = ProgramRun.Poll(Function() ProgramRun.XDoTool("search --name ""^Computer MOT$""") <> "" AndAlso
-                                                  ProgramRun.XDoTool("search --name ""^Checking for Updates...$""") <> "", 120)
+        SawFirstStep = ProgramRun.Poll(Function() ProgramRun.WindowShown("Computer MOT") AndAlso
+                                                  ProgramRun.WindowShown("Checking for Updates..."), 120)
         Run.WaitFor("shutdown.exe", 120)
-        SawLastStep = ProgramRun.XDoTool("search --name ""^Restarting Computer...$""") <> ""
+        SawLastStep = ProgramRun.WindowShown("Restarting Computer...")
         ' Mono writes registry values out three seconds after they are set.
         ProgramRun.Poll(Function() ReadValue(Registry.LocalMachine, SessionManager, "BootExecute") IsNot Nothing AndAlso
                                    ReadValue(Registry.CurrentUser, PageDefrag, "EulaAccepted") IsNot Nothing, 15)

@@ -55,6 +55,11 @@ Public Class ProgramRun
         End Using
     End Function
 
+    ' Whether a window with exactly this title is on the display.
+    Public Shared Function WindowShown(title As String) As Boolean
+        Return XDoTool("search --name ""^" & title & "$""") <> ""
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Process.Start("kill", "-TERM -- -" & proc.Id).WaitForExit()
         proc.WaitForExit(10000)

@@ -11,11 +11,10 @@ Public Class UpdateCheckTests
     <Fact>
     Public Sub NewerFeed_AsksAndHoldsTheStepsUntilAnsweredNo()
         Using run As New ProgramRun(FeedDir("<MOTver><version>2.0</version><latest_url>http://127.0.0.1:8470/</latest_url></MOTver>"))
-            Dim question = """^Update Available$"""
-            Assert.True(ProgramRun.Poll(Function() ProgramRun.XDoTool("search --name " & question) <> "", 120))
+            Assert.True(ProgramRun.Poll(Function() ProgramRun.WindowShown("Update Available"), 120))
             Threading.Thread.Sleep(2000)
             Assert.DoesNotContain(run.Lines, Function(l) l.StartsWith("CCleaner.exe"))
-            ProgramRun.XDoTool("search --name " & question & " windowfocus --sync key Tab Return")
+            ProgramRun.XDoTool("search --name ""^Update Available$"" windowfocus --sync key Tab Return")
             Assert.True(run.WaitFor("shutdown.exe", 60))
         End Using
     End Sub
