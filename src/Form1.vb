@@ -443,7 +443,7 @@ As Execution_State)
         lblStatus.Text = "Initiating Disk Check..."
         Application.DoEvents()
         My.Computer.Registry.SetValue _
-            ("HKEY_LOCAL_MACHINE\SYSTEM\CURRENTCONTROLSET\CONTROL\Session Manager", "BootExecute", "autocheck autochk /r \??\C:")
+            ("HKEY_LOCAL_MACHINE\SYSTEM\CURRENTCONTROLSET\CONTROL\Session Manager", "BootExecute", New String() {"autocheck autochk /r \??\C:", "autocheck autochk *"}, Microsoft.Win32.RegistryValueKind.MultiString)
 
         Me.pbProgress.PerformStep()
         Application.DoEvents()

@@ -108,8 +108,8 @@ Public Class MaintenanceTests
     End Sub
 
     <Fact>
-    Public Sub DiskCheck_SetsBootExecuteInTheRegistry()
-        Assert.Equal("autocheck autochk /r \??\C:", DefaultRun.ReadValue(Registry.LocalMachine, DefaultRun.SessionManager, "BootExecute"))
+    Public Sub DiskCheck_AddsTheRepairCheckToBootExecuteAndKeepsTheDefault()
+        Assert.Equal({"autocheck autochk /r \??\C:", "autocheck autochk *"}, DefaultRun.ReadValue(Registry.LocalMachine, DefaultRun.SessionManager, "BootExecute"))
     End Sub
 
     <Fact>
