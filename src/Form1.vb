@@ -22,7 +22,7 @@ As Execution_State)
         efS = 0
         SetThreadExecutionState(efS)
 
-        If InStr(OSname, "NT 6.1") Then
+        If System.Environment.OSVersion.Platform = PlatformID.Win32NT And System.Environment.OSVersion.Version >= New Version(6, 1) Then
             OSname = "7"
         ElseIf InStr(OSname, "NT 6.0") Then
             OSname = "Vista"
