@@ -19,7 +19,7 @@ As Execution_State)
         OSname = System.Environment.OSVersion.ToString
         Dim myPath = Application.StartupPath
         Dim oWebClient As WebClient = New WebClient
-        efS = 0
+        efS = Execution_State.ES_CONTINUOUS Or Execution_State.ES_SYSTEM_REQUIRED
         SetThreadExecutionState(efS)
 
         If System.Environment.OSVersion.Platform = PlatformID.Win32NT And System.Environment.OSVersion.Version >= New Version(6, 1) Then

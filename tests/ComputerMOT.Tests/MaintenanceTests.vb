@@ -73,9 +73,9 @@ Public Class MaintenanceTests
     End Sub
 
     <Fact>
-    Public Sub KeepAwake_ClearsTheFlagsAtStartAndSetsContinuousBeforeTheRestart()
-        Assert.Equal({"SetThreadExecutionState 0x00000000", "SetThreadExecutionState 0x80000000"}, LinesOf("SetThreadExecutionState"))
-        Assert.Equal("SetThreadExecutionState 0x00000000", lines.First())
+    Public Sub KeepAwake_AsksForTheSystemAtStartAndSetsContinuousBeforeTheRestart()
+        Assert.Equal({"SetThreadExecutionState 0x80000001", "SetThreadExecutionState 0x80000000"}, LinesOf("SetThreadExecutionState"))
+        Assert.Equal("SetThreadExecutionState 0x80000001", lines.First())
     End Sub
 
     <Fact>
