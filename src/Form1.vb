@@ -43,7 +43,7 @@ As Execution_State)
             versionNew = 0
             xmlDoc.XmlResolver = Nothing
             xmlDoc.Load(My.Settings.UpdateFeedURL)
-            versionNew = xmlDoc.GetElementsByTagName("version")(0).InnerText
+            versionNew = Val(xmlDoc.GetElementsByTagName("version")(0).InnerText)
             downloadURL = xmlDoc.GetElementsByTagName("latest_url")(0).InnerText
 
             If versionCurrent < versionNew Then
