@@ -3,7 +3,7 @@ Imports Microsoft.Win32
 ' The program runs one at a time: each run drives the same display, registry and feed port.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-' One run of the start command with its own feed (version 1.4, not newer), held until the restart step.
+' One run of the start command with the stand-in feed of stubs/feed (version 1.4, not newer), held until the restart step.
 Public Class DefaultRun
     Implements IDisposable
 
