@@ -463,7 +463,7 @@ As Execution_State)
             xproc.Close()
         End If
         Me.pbProgress.PerformStep()
-        efS = &H80000000
+        efS = Execution_State.ES_CONTINUOUS
         SetThreadExecutionState(efS)
         lblStatus.Text = "Restarting Computer..."
         xproc.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
