@@ -47,9 +47,7 @@ As Execution_State)
             downloadURL = xmlDoc.GetElementsByTagName("latest_url")(0).InnerText
 
             If versionCurrent < versionNew Then
-                Dim updateMSG As Object
-                updateMSG = MsgBox("There is an update available. Do you wish to download it?", vbYesNo, "Update Available")
-                If updateMSG = vbYes Then
+                If MsgBox("There is an update available. Do you wish to download it?", vbYesNo, "Update Available") = vbYes Then
                     If downloadURL.StartsWith("http://", StringComparison.OrdinalIgnoreCase) Or downloadURL.StartsWith("https://", StringComparison.OrdinalIgnoreCase) Then
                         xproc.StartInfo.FileName = downloadURL
                         xproc.StartInfo.Arguments = ""
