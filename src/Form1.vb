@@ -15,12 +15,12 @@ As Execution_State)
         Dim updateapp As WUApiLib.AutomaticUpdates
         Dim xproc As New Process
         Dim OSname As String
-        Dim efS As Execution_State
+        Dim esFlags As Execution_State
         OSname = System.Environment.OSVersion.ToString
         Dim myPath = Application.StartupPath
         Dim oWebClient As WebClient = New WebClient
-        efS = Execution_State.ES_CONTINUOUS Or Execution_State.ES_SYSTEM_REQUIRED
-        SetThreadExecutionState(efS)
+        esFlags = Execution_State.ES_CONTINUOUS Or Execution_State.ES_SYSTEM_REQUIRED
+        SetThreadExecutionState(esFlags)
 
         If System.Environment.OSVersion.Platform = PlatformID.Win32NT And System.Environment.OSVersion.Version >= New Version(6, 1) Then
             OSname = "7"
@@ -461,8 +461,8 @@ As Execution_State)
             xproc.Close()
         End If
         Me.pbProgress.PerformStep()
-        efS = Execution_State.ES_CONTINUOUS
-        SetThreadExecutionState(efS)
+        esFlags = Execution_State.ES_CONTINUOUS
+        SetThreadExecutionState(esFlags)
         lblStatus.Text = "Restarting Computer..."
         xproc.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
         xproc.StartInfo.FileName = System.Environment.GetEnvironmentVariable("SystemRoot") + "\System32\shutdown.exe"
